@@ -245,7 +245,7 @@ Public Class SkeyValidation
         connstr1 = connstr1 & "UsrName=" & usr & "&"
         connstr1 = connstr1 & "UsrPwd=" & pwd & "&"
         connstr1 = connstr1 & "skey=" & skey
-        s = PHP("http://www.vendor.example/key_validation.php", "POST", connstr1)
+        s = PHP(System.Configuration.ConfigurationManager.AppSettings("KeyValidationUrl"), "POST", connstr1)
         If s = "Activate Key" Then
             Return "Activate Key"
         Else
@@ -599,7 +599,7 @@ err:
 
     Function HaveInternetConnection() As Boolean
         Try
-            Return My.Computer.Network.Ping("www.vendor.example")
+            Return My.Computer.Network.Ping(New Uri(System.Configuration.ConfigurationManager.AppSettings("KeyValidationUrl")).Host)
         Catch
             Return False
         End Try

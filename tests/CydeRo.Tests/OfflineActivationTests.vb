@@ -3,7 +3,7 @@ Imports System.Xml
 
 Public Class OfflineActivationTests
 
-    Private Const Key As String = "ABCDE-FGHIJ-KLMNO-PQRST"
+    Public Const Key As String = "ABCDE-FGHIJ-KLMNO-PQRST"
     Private ReadOnly requestFile As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName(), "Activation_Request.xml")
 
     Private Function Save(ByVal name As String, ByVal email As String, ByVal serialKey As String) As List(Of String)
@@ -32,13 +32,17 @@ Public Class OfflineActivationTests
         Next
     End Sub
 
+    ' One case of each check that the Save and Activate Now handlers make before they go on
+    Public Shared ReadOnly KeyChecks As Object()() = {
+        New Object() {"", "ann@example.org", Key, "Please Enter Name"},
+        New Object() {"Ann Lee", "", Key, "Please Enter Email"},
+        New Object() {"Ann Lee", "ann@example.org", "", "Please enter the Serial Key you have received in Order Confirmation page." & vbCrLf & vbCrLf & "Serial Key can also be found in the Order Confirmation email"},
+        New Object() {"Ann Lee", "ann@example.org", "ABCDE-FGHIJ-KLMNO-PQRS", "Invalid Key"},
+        New Object() {"Ann Lee", "ann@example.org", "ABCDEFGHIJKLMNOPQRSTUVW", "Please copy and paste the Serial Key as it is with hyphens"},
+        New Object() {"Ann Lee", "ann@example.org", "ABCDE-FGHIJKLMNO-PQRSTU", "Invalid Key"}}
+
     <Theory>
-    <InlineData("", "ann@example.org", Key, "Please Enter Name")>
-    <InlineData("Ann Lee", "", Key, "Please Enter Email")>
-    <InlineData("Ann Lee", "ann@example.org", "", "Please enter the Serial Key you have received in Order Confirmation page." & vbCrLf & vbCrLf & "Serial Key can also be found in the Order Confirmation email")>
-    <InlineData("Ann Lee", "ann@example.org", "ABCDE-FGHIJ-KLMNO-PQRS", "Invalid Key")>
-    <InlineData("Ann Lee", "ann@example.org", "ABCDEFGHIJKLMNOPQRSTUVW", "Please copy and paste the Serial Key as it is with hyphens")>
-    <InlineData("Ann Lee", "ann@example.org", "ABCDE-FGHIJKLMNO-PQRSTU", "Invalid Key")>
+    <MemberData(NameOf(KeyChecks))>
     Public Sub EachCheckShowsItsMessageAndWritesNoFile(ByVal name As String, ByVal email As String, ByVal serialKey As String, ByVal message As String)
         Assert.Equal({message}, Save(name, email, serialKey))
         Assert.False(File.Exists(requestFile))
