@@ -21,7 +21,7 @@ Public Class MachineID
         Dim locator As Object = CreateObject("WbemScripting.SWbemLocator")
         Dim service As Object = locator.ConnectServer(".", "root\cimv2")
         For Each item As Object In service.ExecQuery("SELECT " & propertyName & " FROM " & className & condition)
-            Return Convert.ToString(item.Properties_(propertyName).Value).Trim()
+            Return Convert.ToString(item.Properties_.Item(propertyName).Value).Trim()
         Next
         Return ""
     End Function

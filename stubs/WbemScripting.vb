@@ -31,7 +31,9 @@ Public Class SWbemServices
             Case Else
                 Throw New ArgumentException("Unknown WMI class " & words(3))
         End Select
-        Return New List(Of SWbemObject) From {New SWbemObject(words(1), value)}
+        Dim found As New SWbemObject
+        found.Properties_.Add(words(1), New SWbemProperty With {.Value = value})
+        Return New List(Of SWbemObject) From {found}
     End Function
 
     ' The first processor's identity: on x86 vendor, family, model, stepping; on Arm implementer, architecture, variant, part, revision
@@ -67,14 +69,9 @@ Public Class SWbemServices
 End Class
 
 Public Class SWbemObject
-    Private ReadOnly values As New Dictionary(Of String, String)
+    Public ReadOnly Properties_ As New Dictionary(Of String, SWbemProperty)
+End Class
 
-    Public Sub New(ByVal propertyName As String, ByVal value As String)
-        values(propertyName) = value
-    End Sub
-
-    Public Function Properties_(ByVal propertyName As String) As KeyValuePair(Of String, String)
-        Return New KeyValuePair(Of String, String)(propertyName, values(propertyName))
-    End Function
-
+Public Class SWbemProperty
+    Public Value As String
 End Class
