@@ -37,7 +37,7 @@ Public Class ResponseFileTests
     <InlineData("my_request.xml", "This does not seem to be an Activation Response File." & vbCrLf & "Please open Activation Response File and not Activation Request File")>
     Public Sub ActivateRefusesWhatIsNotAResponseFile(ByVal fileName As String, ByVal message As String)
         Dim file As String = ""
-        If fileName <> "" Then file = WriteActivationData(fileName, "ABCDE-FGHIJ-KLMNO-PQRST", "cpu", "mac", "bios", "disk")
+        If fileName <> "" Then file = WriteActivationData(fileName, OfflineActivationTests.Key, "cpu", "mac", "bios", "disk")
         Using wizard As New Wizard("DL")
             wizard.ClickLink("LinkLabel3")
             wizard.Fill("ACResponseFileTbox", file)

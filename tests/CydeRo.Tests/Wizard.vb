@@ -78,10 +78,12 @@ Public Class Wizard
 
     Private Shared Function Field(ByVal owner As Object, ByVal name As String) As Object
         Dim type As Type = owner.GetType()
-        Do Until type.GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic) IsNot Nothing
+        Dim found As FieldInfo = type.GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic)
+        Do While found Is Nothing
             type = type.BaseType
+            found = type.GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic)
         Loop
-        Return type.GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(owner)
+        Return found.GetValue(owner)
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
