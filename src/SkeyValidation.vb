@@ -27,12 +27,12 @@ Public Class SkeyValidation
     End Sub
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        If IsDBNull(CustNameTbox.Text) Then
+        If CustNameTbox.Text = Nothing Then
             MsgBox("Please Enter your name.")
             CustNameTbox.Focus()
             Exit Sub
         End If
-        If IsDBNull(CustEmailTbox.Text) Then
+        If CustEmailTbox.Text = Nothing Then
             MsgBox("Please Enter your Email.")
             CustEmailTbox.Focus()
             Exit Sub

@@ -1,8 +1,8 @@
 ' Stand-in for Windows' WMI scripting service (WbemScripting.SWbemLocator) off Windows.
 ' CydeRo.vbproj compiles it into CydeRo.exe where the OS is not Windows, so that MachineID's
 ' CreateObject finds it; on Windows the real WMI serves. It answers the four queries of
-' MachineID from this machine: /proc/cpuinfo, the network interfaces, the DMI id or
-' machine-id, and the root drive.
+' MachineID from this machine: /proc/cpuinfo, the network interfaces, the machine-id or
+' DMI id, and the root drive.
 
 <System.Runtime.InteropServices.ProgId("WbemScripting.SWbemLocator")> _
 Public Class SWbemLocator
@@ -58,11 +58,12 @@ Public Class SWbemServices
         Return ""
     End Function
 
+    ' /etc/machine-id is readable by every user; the DMI product UUID only by root
     Private Shared Function BiosSerialNumber() As String
         Try
-            Return System.IO.File.ReadAllText("/sys/class/dmi/id/product_uuid").Trim()
-        Catch ex As Exception
             Return System.IO.File.ReadAllText("/etc/machine-id").Trim()
+        Catch ex As Exception
+            Return System.IO.File.ReadAllText("/sys/class/dmi/id/product_uuid").Trim()
         End Try
     End Function
 
