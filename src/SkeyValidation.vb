@@ -19,7 +19,7 @@ Public Class SkeyValidation
         TabControl1.Top = -23
         TabControl1.Left = -5
         If My.Application.CommandLineArgs.Count > 0 Then
-            AppName = My.Application.CommandLineArgs(0).ToString()
+            AppName = My.Application.CommandLineArgs(0)
         End If
         TabControl1.TabPages("ActivationMainPage").Show()
 
